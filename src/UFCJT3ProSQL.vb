@@ -1,0 +1,95 @@
+Imports Std
+Imports System.Data.SqlClient
+Imports Microsoft.Win32
+
+Imports Microsoft.VisualBasic
+Imports System
+Imports System.Collections.Generic
+
+''' <summary>
+''' Reports the professional edition of the product from the uninstall entries, but only when
+''' its version is above 12.
+''' </summary>
+Public Class UFCJT3ProSQL
+    Inherits InstallFinderBase
+
+    Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of Std.SearchParameter)
+        Dim resulut As System.Collections.Generic.List(Of Std.SearchParameter) = Nothing
+
+        '本方法用于搜索软件在注册表中的安装信息
+        Dim strDisplayVersion As String = ""
+        Dim strDisplayName As String = ""
+        Dim listResults As System.Collections.Generic.List(Of Std.SearchParameter)
+
+        listResults = New Generic.List(Of Std.SearchParameter)
+        If listResults.Count = 0 Then
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+            ' Only a name with the professional edition marker counts. Any other edition falls
+            ' through to the 32-bit list.
+            If strDisplayName <> "" And strDisplayName.Contains("专业版") Then
+                If strDisplayVersion <> "" Then
+                    ' The first five characters are converted to a number and compared with
+                    ' 12. For example, "15.00.0100" gives "15.00", which is 15 and is reported
+                    ' as the name plus " V15.00.0100". The version needs at least five
+                    ' characters.
+                    If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                End If
+            Else      '(Registry canot Found keys)
+                ' Searched only when the first list yielded no professional name. A found name
+                ' with a low version does not lead here.
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+                If strDisplayName <> "" And strDisplayName.Contains("专业版") Then
+                    If strDisplayVersion <> "" Then
+                        If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                    End If
+                End If
+            End If
+        End If
+        resulut = listResults
+        Return resulut
+    End Function
+    ''' <summary>
+    ''' Returns the first entry whose name matches and whose version is not empty. A missing key
+    ''' leaves the outputs unchanged.
+    ''' </summary>
+    Private Shared Sub SearchRegedit(ByVal strzcb As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
+        '查询注册表地址
+        '查询到的软件名称
+        '查询到的软件版本
+        Dim h As RegistryKey = Nothing
+        Dim h1 As RegistryKey = Registry.LocalMachine.OpenSubKey(strzcb)
+        If h1 Is Nothing Then Exit Sub
+        Dim keyGuid As String
+        Dim productName As String
+        ' Any exception stops the scan without notice, and the outputs keep their last
+        ' assigned values.
+        Try
+            Dim l As String() = h1.GetSubKeyNames()
+            For i As Integer = 0 To l.Length - 1
+                keyGuid = l(i)
+                h = h1.OpenSubKey(keyGuid)
+                productName = ""
+                productName = h.GetValue("DisplayName")
+                If Not productName Like LikeName Then Continue For
+                DisplayName = productName
+                ' A match with an empty version is kept only until a later match replaces it.
+                DisplayVersion = h.GetValue("DisplayVersion").ToString().Trim()
+                If DisplayVersion <> "" Then
+
+                    ' The version is removed from the name before its leading V is dropped, so
+                    ' "X V15.0" with version "V15.0" becomes "X" and "15.0".
+                    If DisplayName.Contains(DisplayVersion) Then
+                        DisplayName = DisplayName.Replace(DisplayVersion, "").Trim()
+                    End If
+                    If DisplayVersion.ToUpper().StartsWith("V") Then
+                        DisplayVersion = DisplayVersion.Substring(1, DisplayVersion.Length - 1)
+                    End If
+                    Exit Sub
+                End If
+            Next
+        Catch
+        Finally
+            If h1 IsNot Nothing Then h1.Close()
+        End Try
+    End Sub
+End Class
