@@ -1,0 +1,95 @@
+Imports Microsoft.Win32
+Imports Std
+Imports TelraRia
+Imports Xunit
+
+''' <summary>
+''' Runs the finders against Mono's registry store, kept in a fresh temporary folder. All tests
+''' share it, so they stay in this one class and do not run in parallel.
+''' </summary>
+Public Class FinderTests
+    Implements IDisposable
+
+    Private Const Native As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall"
+    Private Const Wow As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall"
+    Private ReadOnly added As New List(Of String)
+
+    Shared Sub New()
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()))
+    End Sub
+
+    Private Sub AddEntry(list As String, name As String, version As String)
+        Dim path As String = list & "\" & Guid.NewGuid().ToString("B")
+        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(path)
+            key.SetValue("DisplayName", name)
+            key.SetValue("DisplayVersion", version)
+        End Using
+        added.Add(path)
+    End Sub
+
+    Private Sub RemoveEntries()
+        For Each path As String In added
+            Registry.LocalMachine.DeleteSubKeyTree(path, False)
+        Next
+        added.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveEntries()
+    End Sub
+
+    Private Shared Function Run(finder As Type) As List(Of SearchParameter)
+        Return CType(Activator.CreateInstance(finder), InstallFinderBase).GetInstallResults()
+    End Function
+
+    <Theory>
+    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
+    Public Sub ReportsItsEdition(finder As Type, name As String)
+        AddEntry(Native, "Other Program", "20.0")
+        AddEntry(Native, name, "13.00.0100")
+
+        Dim results As List(Of SearchParameter) = Run(finder)
+
+        Assert.Equal(1, results.Count)
+        Assert.Equal(name & " V13.00.0100", results(0).Text)
+        Assert.Equal("", results(0).Value)
+    End Sub
+
+    <Theory>
+    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版", "畅捷通T+ 专业版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版", "畅捷通T+ 标准版")>
+    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版", "畅捷通T+ 普及版")>
+    Public Sub SkipsVersion12AndOtherEditions(finder As Type, name As String, other As String)
+        AddEntry(Native, name, "12.00.0100")
+        Assert.Empty(Run(finder))
+        RemoveEntries()
+
+        AddEntry(Native, other, "13.00.0100")
+        Assert.Empty(Run(finder))
+    End Sub
+
+    <Theory>
+    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
+    Public Sub Searches32BitListOnlyWithoutNativeName(finder As Type, name As String)
+        AddEntry(Wow, name, "14.00.0100")
+        Assert.Equal(name & " V14.00.0100", Run(finder).Single().Text)
+
+        AddEntry(Native, name, "12.00.0100")
+        Assert.Empty(Run(finder))
+    End Sub
+
+    <Theory>
+    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
+    Public Sub TakesVersionOutOfNameAndDropsLeadingV(finder As Type, name As String)
+        AddEntry(Native, name & " V13.00.0100", "V13.00.0100")
+
+        Assert.Equal(name & " V13.00.0100", Run(finder).Single().Text)
+    End Sub
+
+End Class
