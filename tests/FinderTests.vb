@@ -12,6 +12,7 @@ Public Class FinderTests
 
     Private Const Native As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall"
     Private Const Wow As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall"
+    Private Const Product As String = "畅捷通T+ "
     Private ReadOnly added As New List(Of String)
 
     Shared Sub New()
@@ -43,53 +44,53 @@ Public Class FinderTests
     End Function
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
-    Public Sub ReportsItsEdition(finder As Type, name As String)
+    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    Public Sub ReportsItsEdition(finder As Type, edition As String)
         AddEntry(Native, "Other Program", "20.0")
-        AddEntry(Native, name, "13.00.0100")
+        AddEntry(Native, Product & edition, "13.00.0100")
 
         Dim results As List(Of SearchParameter) = Run(finder)
 
         Assert.Equal(1, results.Count)
-        Assert.Equal(name & " V13.00.0100", results(0).Text)
+        Assert.Equal(Product & edition & " V13.00.0100", results(0).Text)
         Assert.Equal("", results(0).Value)
     End Sub
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版", "畅捷通T+ 专业版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版", "畅捷通T+ 标准版")>
-    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版", "畅捷通T+ 普及版")>
-    Public Sub SkipsVersion12AndOtherEditions(finder As Type, name As String, other As String)
-        AddEntry(Native, name, "12.00.0100")
+    <InlineData(GetType(StandardEditionInstallFinder), "标准版", "专业版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "普及版", "标准版")>
+    <InlineData(GetType(UFCJT3ProSQL), "专业版", "普及版")>
+    Public Sub SkipsVersion12AndOtherEditions(finder As Type, edition As String, otherEdition As String)
+        AddEntry(Native, Product & edition, "12.00.0100")
         Assert.Empty(Run(finder))
         RemoveEntries()
 
-        AddEntry(Native, other, "13.00.0100")
+        AddEntry(Native, Product & otherEdition, "13.00.0100")
         Assert.Empty(Run(finder))
     End Sub
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
-    Public Sub Searches32BitListOnlyWithoutNativeName(finder As Type, name As String)
-        AddEntry(Wow, name, "14.00.0100")
-        Assert.Equal(name & " V14.00.0100", Run(finder).Single().Text)
+    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    Public Sub Searches32BitListOnlyWithoutNativeName(finder As Type, edition As String)
+        AddEntry(Wow, Product & edition, "14.00.0100")
+        Assert.Equal(Product & edition & " V14.00.0100", Run(finder).Single().Text)
 
-        AddEntry(Native, name, "12.00.0100")
+        AddEntry(Native, Product & edition, "12.00.0100")
         Assert.Empty(Run(finder))
     End Sub
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "畅捷通T+ 标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "畅捷通T+ 普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "畅捷通T+ 专业版")>
-    Public Sub TakesVersionOutOfNameAndDropsLeadingV(finder As Type, name As String)
-        AddEntry(Native, name & " V13.00.0100", "V13.00.0100")
+    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
+    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
+    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    Public Sub TakesVersionOutOfNameAndDropsLeadingV(finder As Type, edition As String)
+        AddEntry(Native, Product & edition & " V13.00.0100", "V13.00.0100")
 
-        Assert.Equal(name & " V13.00.0100", Run(finder).Single().Text)
+        Assert.Equal(Product & edition & " V13.00.0100", Run(finder).Single().Text)
     End Sub
 
 End Class
