@@ -15,6 +15,11 @@ Public Class FinderTests
     Private Const Product As String = "畅捷通T+ "
     Private ReadOnly added As New List(Of String)
 
+    Public Shared ReadOnly Property Editions As New TheoryData(Of Type, String) From {
+        {GetType(StandardEditionInstallFinder), "标准版"},
+        {GetType(UFCJT3PlusSQL), "普及版"},
+        {GetType(UFCJT3ProSQL), "专业版"}}
+
     Shared Sub New()
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()))
     End Sub
@@ -44,9 +49,7 @@ Public Class FinderTests
     End Function
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    <MemberData(NameOf(Editions))>
     Public Sub ReportsItsEdition(finder As Type, edition As String)
         AddEntry(Native, "Other Program", "20.0")
         AddEntry(Native, Product & edition, "13.00.0100")
@@ -72,9 +75,7 @@ Public Class FinderTests
     End Sub
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    <MemberData(NameOf(Editions))>
     Public Sub Searches32BitListOnlyWithoutNativeName(finder As Type, edition As String)
         AddEntry(Wow, Product & edition, "14.00.0100")
         Assert.Equal(Product & edition & " V14.00.0100", Run(finder).Single().Text)
@@ -84,9 +85,7 @@ Public Class FinderTests
     End Sub
 
     <Theory>
-    <InlineData(GetType(StandardEditionInstallFinder), "标准版")>
-    <InlineData(GetType(UFCJT3PlusSQL), "普及版")>
-    <InlineData(GetType(UFCJT3ProSQL), "专业版")>
+    <MemberData(NameOf(Editions))>
     Public Sub TakesVersionOutOfNameAndDropsLeadingV(finder As Type, edition As String)
         AddEntry(Native, Product & edition & " V13.00.0100", "V13.00.0100")
 
