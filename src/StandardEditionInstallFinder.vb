@@ -15,7 +15,7 @@ Public Class StandardEditionInstallFinder
                 If t2 <> "" Then
                     ' The first five characters are read as a number, so "13.000.1" becomes
                     ' "13.00", or 13, which passes; version 12 itself fails.
-                    If CDbl(t2.Substring(0, 5)) > 12 Then
+                    If Val(Left(t2, 5)) > 12 Then
 
                         results.Add(New SearchParameter(IIf(t2 = "", t3, t3 & " V" & t2), ""))
                     End If
@@ -26,7 +26,7 @@ Public Class StandardEditionInstallFinder
                 SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", t3, t2)
                 If t3 <> "" And t3.Contains("标准版") Then
                     If t2 <> "" Then
-                        If CDbl(t2.Substring(0, 5)) > 12 Then
+                        If Val(Left(t2, 5)) > 12 Then
 
                             results.Add(New SearchParameter(IIf(t2 = "", t3, t3 & " V" & t2), ""))
                         End If

@@ -30,8 +30,8 @@ Public Class UFCJT3PlusSQL
                 If strDisplayVersion <> "" Then
                     ' The first five characters of the version are converted to a number and
                     ' must be more than 12. For example, "13.00.1234" gives "13.00", which is
-                    ' 13 and passes. The version needs at least five characters.
-                    If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                    ' 13 and passes. A shorter version is read whole, and "13.0.1" gives 13 too.
+                    If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                 End If
             Else      '(Registry canot Found keys)
                 ' Reached only when the first list gave no basic edition name. A found name
@@ -39,7 +39,7 @@ Public Class UFCJT3PlusSQL
                 SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
                 If strDisplayName <> "" And strDisplayName.Contains("普及版") Then
                     If strDisplayVersion <> "" Then
-                        If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                        If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                     End If
                 End If
             End If

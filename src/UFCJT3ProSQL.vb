@@ -30,9 +30,9 @@ Public Class UFCJT3ProSQL
                 If strDisplayVersion <> "" Then
                     ' The first five characters are converted to a number and compared with
                     ' 12. For example, "15.00.0100" gives "15.00", which is 15 and is reported
-                    ' as the name plus " V15.00.0100". The version needs at least five
-                    ' characters.
-                    If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                    ' as the name plus " V15.00.0100". A shorter version is read whole, and
+                    ' "15.0.1" gives 15 too.
+                    If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                 End If
             Else      '(Registry canot Found keys)
                 ' Searched only when the first list yielded no professional name. A found name
@@ -40,7 +40,7 @@ Public Class UFCJT3ProSQL
                 SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
                 If strDisplayName <> "" And strDisplayName.Contains("专业版") Then
                     If strDisplayVersion <> "" Then
-                        If strDisplayVersion.Substring(0, 5) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
+                        If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                     End If
                 End If
             End If

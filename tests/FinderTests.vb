@@ -51,14 +51,17 @@ Public Class FinderTests
     <Theory>
     <MemberData(NameOf(Editions))>
     Public Sub ReportsItsEdition(finder As Type, edition As String)
-        AddEntry(Native, "Other Program", "20.0")
-        AddEntry(Native, Product & edition, "13.00.0100")
+        For Each version As String In {"13.00.0100", "13.1", "13.0.1"}
+            AddEntry(Native, "Other Program", "20.0")
+            AddEntry(Native, Product & edition, version)
 
-        Dim results As List(Of SearchParameter) = Run(finder)
+            Dim results As List(Of SearchParameter) = Run(finder)
 
-        Assert.Equal(1, results.Count)
-        Assert.Equal(Product & edition & " V13.00.0100", results(0).Text)
-        Assert.Equal("", results(0).Value)
+            Assert.Equal(1, results.Count)
+            Assert.Equal(Product & edition & " V" & version, results(0).Text)
+            Assert.Equal("", results(0).Value)
+            RemoveEntries()
+        Next
     End Sub
 
     <Theory>
