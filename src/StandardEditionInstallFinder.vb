@@ -10,7 +10,7 @@ Public Class StandardEditionInstallFinder
         Dim results As New List(Of SearchParameter)
         If results.Count = 0 Then
 
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", t3, t2)
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", t3, t2)
             If t3 <> "" And t3.Contains("标准版") Then
                 If t2 <> "" Then
                     ' The first five characters are read as a number, so "13.000.1" becomes
@@ -23,7 +23,7 @@ Public Class StandardEditionInstallFinder
             Else
                 ' The 32-bit registry view is searched only when the native view gave no
                 ' standard-edition name.
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", t3, t2)
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", t3, t2)
                 If t3 <> "" And t3.Contains("标准版") Then
                     If t2 <> "" Then
                         If Val(Left(t2, 5)) > 12 Then
@@ -59,7 +59,7 @@ Public Class StandardEditionInstallFinder
                     Continue For
                 End If
                 DisplayName = t1
-                DisplayVersion = rkroot.GetValue("DisplayVersion").ToString.Trim
+                DisplayVersion = rkroot.GetValue("DisplayVersion", "").ToString.Trim
 
                 '直接返回
                 If DisplayVersion <> "" Then

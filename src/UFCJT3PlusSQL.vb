@@ -23,7 +23,7 @@ Public Class UFCJT3PlusSQL
 
         listResults = New Generic.List(Of Std.SearchParameter)
         If listResults.Count = 0 Then
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*普及版*", strDisplayName, strDisplayVersion)
             ' Only a name with the basic edition marker counts. A match of any other edition
             ' falls through to the 32-bit list.
             If strDisplayName <> "" And strDisplayName.Contains("普及版") Then
@@ -36,7 +36,7 @@ Public Class UFCJT3PlusSQL
             Else      '(Registry canot Found keys)
                 ' Reached only when the first list gave no basic edition name. A found name
                 ' with a low or empty version does not lead here.
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*普及版*", strDisplayName, strDisplayVersion)
                 If strDisplayName <> "" And strDisplayName.Contains("普及版") Then
                     If strDisplayVersion <> "" Then
                         If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
@@ -75,7 +75,7 @@ Public Class UFCJT3PlusSQL
                 DisplayName = productName
                 ' A matching entry with an empty version stays in the outputs only until a
                 ' later match overwrites it.
-                DisplayVersion = h.GetValue("DisplayVersion").ToString().Trim()
+                DisplayVersion = h.GetValue("DisplayVersion", "").ToString().Trim()
                 If DisplayVersion <> "" Then
 
                     ' The name is cleaned before the leading V is stripped. For example, "X

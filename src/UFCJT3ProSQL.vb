@@ -23,7 +23,7 @@ Public Class UFCJT3ProSQL
 
         listResults = New Generic.List(Of Std.SearchParameter)
         If listResults.Count = 0 Then
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*专业版*", strDisplayName, strDisplayVersion)
             ' Only a name with the professional edition marker counts. Any other edition falls
             ' through to the 32-bit list.
             If strDisplayName <> "" And strDisplayName.Contains("专业版") Then
@@ -37,7 +37,7 @@ Public Class UFCJT3ProSQL
             Else      '(Registry canot Found keys)
                 ' Searched only when the first list yielded no professional name. A found name
                 ' with a low version does not lead here.
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*", strDisplayName, strDisplayVersion)
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*专业版*", strDisplayName, strDisplayVersion)
                 If strDisplayName <> "" And strDisplayName.Contains("专业版") Then
                     If strDisplayVersion <> "" Then
                         If Val(Left(strDisplayVersion, 5)) > 12 Then listResults.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
@@ -73,7 +73,7 @@ Public Class UFCJT3ProSQL
                 If Not productName Like LikeName Then Continue For
                 DisplayName = productName
                 ' A match with an empty version is kept only until a later match replaces it.
-                DisplayVersion = h.GetValue("DisplayVersion").ToString().Trim()
+                DisplayVersion = h.GetValue("DisplayVersion", "").ToString().Trim()
                 If DisplayVersion <> "" Then
 
                     ' The version is removed from the name before its leading V is dropped, so

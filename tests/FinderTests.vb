@@ -24,11 +24,11 @@ Public Class FinderTests
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()))
     End Sub
 
-    Private Sub AddEntry(list As String, name As String, version As String)
-        Dim path As String = list & "\" & Guid.NewGuid().ToString("B")
+    Private Sub AddEntry(list As String, name As String, version As String, Optional keyName As String = Nothing)
+        Dim path As String = list & "\" & If(keyName, Guid.NewGuid().ToString("B"))
         Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(path)
             key.SetValue("DisplayName", name)
-            key.SetValue("DisplayVersion", version)
+            If version IsNot Nothing Then key.SetValue("DisplayVersion", version)
         End Using
         added.Add(path)
     End Sub
@@ -60,6 +60,20 @@ Public Class FinderTests
             Assert.Equal(1, results.Count)
             Assert.Equal(Product & edition & " V" & version, results(0).Text)
             Assert.Equal("", results(0).Value)
+            RemoveEntries()
+        Next
+    End Sub
+
+    <Theory>
+    <MemberData(NameOf(Editions))>
+    Public Sub FindsItsEntryAfterOtherMatchingEntries(finder As Type, edition As String)
+        Dim entries As String(,) = {{Product & edition, Nothing}, {Product & "工具", "20.0"}, {Product & edition, "13.00.0100"}}
+        ' The store lists keys in an order of its own, so each entry takes each key in turn.
+        For shift As Integer = 0 To 2
+            For i As Integer = 0 To 2
+                AddEntry(Native, entries((i + shift) Mod 3, 0), entries((i + shift) Mod 3, 1), "{" & i & "}")
+            Next
+            Assert.Equal(Product & edition & " V13.00.0100", Run(finder).Single().Text)
             RemoveEntries()
         Next
     End Sub
