@@ -51,6 +51,9 @@ Public Class StandardEditionInstallFinder
         Try
             Dim rkTmpkeys As String() = rkTmp.GetSubKeyNames()
             For Each keyStr As String In rkTmpkeys
+                If rkroot IsNot Nothing Then
+                    rkroot.Close()
+                End If
                 rkroot = rkTmp.OpenSubKey(keyStr)
                 Dim t1 As String = ""
                 t1 = CStr(rkroot.GetValue("DisplayName"))
@@ -86,6 +89,9 @@ Public Class StandardEditionInstallFinder
         Finally
             If rkTmp IsNot Nothing Then
                 rkTmp.Close()
+            End If
+            If rkroot IsNot Nothing Then
+                rkroot.Close()
             End If
         End Try
     End Sub

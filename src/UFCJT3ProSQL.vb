@@ -67,6 +67,7 @@ Public Class UFCJT3ProSQL
             Dim l As String() = h1.GetSubKeyNames()
             For i As Integer = 0 To l.Length - 1
                 keyGuid = l(i)
+                If h IsNot Nothing Then h.Close()
                 h = h1.OpenSubKey(keyGuid)
                 productName = ""
                 productName = h.GetValue("DisplayName")
@@ -90,6 +91,7 @@ Public Class UFCJT3ProSQL
         Catch
         Finally
             If h1 IsNot Nothing Then h1.Close()
+            If h IsNot Nothing Then h.Close()
         End Try
     End Sub
 End Class
