@@ -5,30 +5,30 @@ Public Class StandardEditionInstallFinder
     Inherits InstallFinderBase
 
     Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of Std.SearchParameter)
-        Dim t2 As String = ""
-        Dim t3 As String = ""
+        Dim strDisplayVersion As String = ""
+        Dim strDisplayName As String = ""
         Dim results As New List(Of SearchParameter)
         If results.Count = 0 Then
 
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", t3, t2)
-            If t3 <> "" And t3.Contains("标准版") Then
-                If t2 <> "" Then
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", strDisplayName, strDisplayVersion)
+            If strDisplayName <> "" And strDisplayName.Contains("标准版") Then
+                If strDisplayVersion <> "" Then
                     ' The first five characters are read as a number, so "13.000.1" becomes
                     ' "13.00", or 13, which passes; version 12 itself fails.
-                    If Val(Left(t2, 5)) > 12 Then
+                    If Val(Left(strDisplayVersion, 5)) > 12 Then
 
-                        results.Add(New SearchParameter(IIf(t2 = "", t3, t3 & " V" & t2), ""))
+                        results.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                     End If
                 End If
             Else
                 ' The 32-bit registry view is searched only when the native view gave no
                 ' standard-edition name.
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", t3, t2)
-                If t3 <> "" And t3.Contains("标准版") Then
-                    If t2 <> "" Then
-                        If Val(Left(t2, 5)) > 12 Then
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*畅捷通T+*标准版*", strDisplayName, strDisplayVersion)
+                If strDisplayName <> "" And strDisplayName.Contains("标准版") Then
+                    If strDisplayVersion <> "" Then
+                        If Val(Left(strDisplayVersion, 5)) > 12 Then
 
-                            results.Add(New SearchParameter(IIf(t2 = "", t3, t3 & " V" & t2), ""))
+                            results.Add(New SearchParameter(IIf(strDisplayVersion = "", strDisplayName, strDisplayName & " V" & strDisplayVersion), ""))
                         End If
                     End If
                 End If
@@ -41,28 +41,28 @@ Public Class StandardEditionInstallFinder
     ''' <summary>
     ''' 查询注册表
     ''' </summary>
-    Private Shared Sub SearchRegedit(strzcb As String, LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
-        Dim rkroot As RegistryKey = Nothing
-        Dim rkTmp As RegistryKey = Registry.LocalMachine.OpenSubKey(strzcb)
+    Private Shared Sub SearchRegedit(registryPath As String, LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
+        Dim entryKey As RegistryKey = Nothing
+        Dim uninstallKey As RegistryKey = Registry.LocalMachine.OpenSubKey(registryPath)
         ' Without the key, both ByRef outputs keep their empty values.
-        If rkTmp Is Nothing Then
+        If uninstallKey Is Nothing Then
             Return
         End If
         Try
-            Dim rkTmpkeys As String() = rkTmp.GetSubKeyNames()
-            For Each keyStr As String In rkTmpkeys
-                If rkroot IsNot Nothing Then
-                    rkroot.Close()
+            Dim keyNames As String() = uninstallKey.GetSubKeyNames()
+            For Each keyStr As String In keyNames
+                If entryKey IsNot Nothing Then
+                    entryKey.Close()
                 End If
-                rkroot = rkTmp.OpenSubKey(keyStr)
-                Dim t1 As String = ""
-                t1 = CStr(rkroot.GetValue("DisplayName"))
-                If Not t1 Like LikeName Then
+                entryKey = uninstallKey.OpenSubKey(keyStr)
+                Dim productName As String = ""
+                productName = CStr(entryKey.GetValue("DisplayName"))
+                If Not productName Like LikeName Then
 
                     Continue For
                 End If
-                DisplayName = t1
-                DisplayVersion = rkroot.GetValue("DisplayVersion", "").ToString.Trim
+                DisplayName = productName
+                DisplayVersion = entryKey.GetValue("DisplayVersion", "").ToString.Trim
 
                 '直接返回
                 If DisplayVersion <> "" Then
@@ -87,11 +87,11 @@ Public Class StandardEditionInstallFinder
             Next
         Catch
         Finally
-            If rkTmp IsNot Nothing Then
-                rkTmp.Close()
+            If uninstallKey IsNot Nothing Then
+                uninstallKey.Close()
             End If
-            If rkroot IsNot Nothing Then
-                rkroot.Close()
+            If entryKey IsNot Nothing Then
+                entryKey.Close()
             End If
         End Try
     End Sub

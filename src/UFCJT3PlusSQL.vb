@@ -51,32 +51,32 @@ Public Class UFCJT3PlusSQL
     ''' When the key cannot be opened, both outputs are left untouched, so the caller keeps its
     ''' earlier values.
     ''' </summary>
-    Private Shared Sub SearchRegedit(ByVal strzcb As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
+    Private Shared Sub SearchRegedit(ByVal registryPath As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
         '查询注册表地址
         '查询到的软件名称
         '查询到的软件版本
-        Dim h As RegistryKey = Nothing
-        Dim h1 As RegistryKey = Registry.LocalMachine.OpenSubKey(strzcb)
-        If h1 Is Nothing Then Exit Sub
+        Dim entryKey As RegistryKey = Nothing
+        Dim uninstallKey As RegistryKey = Registry.LocalMachine.OpenSubKey(registryPath)
+        If uninstallKey Is Nothing Then Exit Sub
         Dim keyGuid As String
         Dim productName As String
         ' Any exception ends the scan silently, and the outputs hold whatever was last
         ' assigned.
         Try
-            Dim l As String() = h1.GetSubKeyNames()
-            For i As Integer = 0 To l.Length - 1
-                keyGuid = l(i)
-                If h IsNot Nothing Then h.Close()
-                h = h1.OpenSubKey(keyGuid)
+            Dim keyNames As String() = uninstallKey.GetSubKeyNames()
+            For i As Integer = 0 To keyNames.Length - 1
+                keyGuid = keyNames(i)
+                If entryKey IsNot Nothing Then entryKey.Close()
+                entryKey = uninstallKey.OpenSubKey(keyGuid)
                 productName = ""
-                productName = h.GetValue("DisplayName")
+                productName = entryKey.GetValue("DisplayName")
                 ' Like with wildcards at both ends matches the pattern anywhere in the name.
                 ' An entry without a DisplayName is skipped.
                 If Not productName Like LikeName Then Continue For
                 DisplayName = productName
                 ' A matching entry with an empty version stays in the outputs only until a
                 ' later match overwrites it.
-                DisplayVersion = h.GetValue("DisplayVersion", "").ToString().Trim()
+                DisplayVersion = entryKey.GetValue("DisplayVersion", "").ToString().Trim()
                 If DisplayVersion <> "" Then
 
                     ' The name is cleaned before the leading V is stripped. For example, "X
@@ -92,8 +92,8 @@ Public Class UFCJT3PlusSQL
             Next
         Catch
         Finally
-            If h1 IsNot Nothing Then h1.Close()
-            If h IsNot Nothing Then h.Close()
+            If uninstallKey IsNot Nothing Then uninstallKey.Close()
+            If entryKey IsNot Nothing Then entryKey.Close()
         End Try
     End Sub
 End Class
