@@ -14,7 +14,6 @@ Public Class UFCJT3PlusSQL
     Inherits InstallFinderBase
 
     Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of Std.SearchParameter)
-        Dim resulut As System.Collections.Generic.List(Of Std.SearchParameter) = Nothing
 
         '本方法用于搜索软件在注册表中的安装信息
         Dim strDisplayVersion As String = ""
@@ -44,8 +43,7 @@ Public Class UFCJT3PlusSQL
                 End If
             End If
         End If
-        resulut = listResults
-        Return resulut
+        Return listResults
     End Function
     ''' <summary>
     ''' When the key cannot be opened, both outputs are left untouched, so the caller keeps its

@@ -14,7 +14,6 @@ Public Class UFCJT3ProSQL
     Inherits InstallFinderBase
 
     Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of Std.SearchParameter)
-        Dim resulut As System.Collections.Generic.List(Of Std.SearchParameter) = Nothing
 
         '本方法用于搜索软件在注册表中的安装信息
         Dim strDisplayVersion As String = ""
@@ -45,8 +44,7 @@ Public Class UFCJT3ProSQL
                 End If
             End If
         End If
-        resulut = listResults
-        Return resulut
+        Return listResults
     End Function
     ''' <summary>
     ''' Returns the first entry whose name matches and whose version is not empty. A missing key
